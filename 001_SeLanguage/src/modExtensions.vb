@@ -74,6 +74,7 @@ Public Module modExtensions
     ''' c.Name are kept, keyed by the second part. Two keys with the same second part for one
     ''' control make SortedList.Add throw.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub EditLanguageResource(ByVal c As Control, ByVal sResourcePath As String, ByVal sResourceFilenameWithoutPath As String, ByVal TextKeys As Dictionary(Of String, String))
         Dim ControlTexts As New SortedList(Of String, String)
         For Each key As String In TextKeys.Keys

@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports Se
 Imports System.Runtime.InteropServices
 
 Namespace Global.NorleVik

@@ -430,4 +430,62 @@ Namespace Exception.Argument
 		End Sub 'New
 	End Class
 
+	' Create the custom exception.
+	<Serializable()> _
+	Public Class [Type]
+		Inherits Base
+
+		' Create various constructors.
+		' This constructor has no parameters. 
+		Public Sub New(Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			' Date.CompareTo throws this with the name of the unsupported argument type as Message.
+			MyBase.New(ErrNumber, iError, eReason)
+		End Sub
+
+		' You can create as many custom constructors as you need.
+		Public Sub New(ByVal message As String, Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			MyBase.New(message, ErrNumber, iError, eReason)
+		End Sub
+
+		Public Sub New(ByVal message As String, ByVal innerException As System.Exception, Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			MyBase.New(message, innerException, ErrNumber, iError, eReason)
+		End Sub
+
+
+		' The serialization constructor calls the
+		' base class serialization constructor.
+		Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+			MyBase.New(info, context)
+		End Sub 'New
+	End Class
+
+	' Create the custom exception.
+	<Serializable()> _
+	Public Class [NotFound]
+		Inherits Base
+
+		' Create various constructors.
+		' This constructor has no parameters. 
+		Public Sub New(Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			' SecurityAttributes.New throws this for a name that Add never registered.
+			MyBase.New(ErrNumber, iError, eReason)
+		End Sub
+
+		' You can create as many custom constructors as you need.
+		Public Sub New(ByVal message As String, Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			MyBase.New(message, ErrNumber, iError, eReason)
+		End Sub
+
+		Public Sub New(ByVal message As String, ByVal innerException As System.Exception, Optional ByVal ErrNumber As Integer = 0, Optional ByVal iError As Integer = 0, Optional ByVal eReason As Integer = 0)
+			MyBase.New(message, innerException, ErrNumber, iError, eReason)
+		End Sub
+
+
+		' The serialization constructor calls the
+		' base class serialization constructor.
+		Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+			MyBase.New(info, context)
+		End Sub 'New
+	End Class
+
 End Namespace
