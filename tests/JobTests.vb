@@ -124,7 +124,7 @@ Public Class JobTests
                                                         Application.ExitThread()
                                                     End Sub
                                 l.Add(New Se.Job())
-                                Application.Run()
+                                Application.Run(New Form)
                             End Sub)
         t.IsBackground = True
         t.SetApartmentState(ApartmentState.STA)
