@@ -1,14 +1,14 @@
 ''' <summary>
 ''' Shows 002_Se at work on the command line's input:
-'''   SeExample date days group delay-ms [delay-ms ...]
+'''   SeExample date days group file-size delay-ms [delay-ms ...]
 ''' </summary>
 Module Program
     ''' <summary>Receives the events of the COM class, as a COM client declares it WithEvents.</summary>
     Private WithEvents Events As NorleVik.Permission
 
     Sub Main(ByVal args() As String)
-        If args.Length < 4 Then
-            Console.WriteLine("usage: SeExample date days group delay-ms [delay-ms ...]")
+        If args.Length < 5 Then
+            Console.WriteLine("usage: SeExample date days group file-size delay-ms [delay-ms ...]")
             Environment.Exit(1)
         End If
 
@@ -19,7 +19,7 @@ Module Program
         ' Jobs come due in the order of their delays; the worker raises Event for each.
         Dim jobs As New Se.Job.TimeList(16, "example", False)
         Dim started As Long = Se.DateTime.PerformanceCounter()
-        Dim left As Integer = args.Length - 3
+        Dim left As Integer = args.Length - 4
         Dim done As New Threading.ManualResetEvent(False)
         AddHandler jobs.Event, Sub()
                                    Dim j As Se.Job = jobs.NextJob()
@@ -30,7 +30,7 @@ Module Program
                                    End While
                                    If left = 0 Then done.Set()
                                End Sub
-        For i As Integer = 3 To args.Length - 1
+        For i As Integer = 4 To args.Length - 1
             jobs.Add(CInt(args(i)), New Se.Job("delay " & args(i)))
         Next
         done.WaitOne()
@@ -47,6 +47,21 @@ Module Program
         p.OnLogOn()
         Console.WriteLine("after OnLogOn: Level {0}, Grant {1}", p.Level, p.Grant("group"))
         p.Close()
+
+        ' Win32 objects made with a registered security descriptor (through stubs/win32 here).
+        Se.SecurityAttributes.Add("example", {1, 0, 0, 0})
+        Dim sa As New Se.SecurityAttributes("Example")
+        Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "SeExample.bin")
+        IO.File.Delete(file)
+        Dim made As IO.FileInfo = sa.CreateEmptyFile(file, CLng(args(3)))
+        Console.WriteLine("CreateEmptyFile: {0}, {1} bytes", made.FullName, New IO.FileInfo(file).Length)
+        Dim name As String = Se.SecurityAttributes.Namespace(Se.SecurityAttributes.KernelObject.Local, "SeExample")
+        Console.WriteLine("CreateMutex(""{0}"", CreateNew): {1}", name, sa.CreateMutex(name, Se.SecurityAttributes.Disposition.CreateNew).GetType().Name)
+        Try
+            sa.CreateMutex(name, Se.SecurityAttributes.Disposition.CreateNew)
+        Catch ex As Se.Exception.Access.AlreadyExists
+            Console.WriteLine("CreateMutex(""{0}"", CreateNew) again: {1}, code {2}", name, ex.TypeNameThis, ex.ErrNumber)
+        End Try
     End Sub
 
     Private Sub Events_UserChanged() Handles Events.UserChanged
