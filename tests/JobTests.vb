@@ -1,5 +1,5 @@
-Imports System.IO
 Imports System.Threading
+Imports System.Windows.Forms
 
 Public Class JobTests
     ''' <summary>Waits, a few seconds at most, until the condition holds.</summary>
@@ -110,12 +110,36 @@ Public Class JobTests
 
     <Fact>
     Public Sub InvokedOnTheCreatingThreadAndDisposedWithIt()
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(JobTests).Assembly.Location), "InvokeProbe.exe") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(start)
-            Dim output As String = p.StandardOutput.ReadToEnd()
-            Assert.True(p.WaitForExit(30000))
-            Assert.Equal({"handler=creator", "disposed before exit=False", "disposed after exit=True"}, output.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries))
-        End Using
+        Dim handlerThread As Integer = -1
+        Dim ownThread As Integer
+        Dim l As Se.Job.List = Nothing
+        Dim disposedBeforeExit As Boolean = True
+        Dim failure As System.Exception = Nothing
+        ' The thread that creates the list runs a message loop, as a program's UI thread does.
+        Dim t As New Thread(Sub()
+                                Try
+                                    ownThread = Thread.CurrentThread.ManagedThreadId
+                                    l = New Se.Job.List(16, "invoke", True)
+                                    AddHandler l.Event, Sub()
+                                                            handlerThread = Thread.CurrentThread.ManagedThreadId
+                                                            l.NextJob()
+                                                            disposedBeforeExit = l.IsDisposed
+                                                            Application.ExitThread()
+                                                        End Sub
+                                    l.Add(New Se.Job())
+                                    Application.Run(New Form)
+                                Catch ex As System.Exception
+                                    failure = ex
+                                End Try
+                            End Sub)
+        t.IsBackground = True
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        Assert.True(t.Join(10000))
+        Assert.Null(failure)
+        Assert.Equal(ownThread, handlerThread)
+        Assert.False(disposedBeforeExit)
+        Assert.True(l.IsDisposed)
     End Sub
 
     <Fact>
