@@ -8,12 +8,19 @@ Imports Se.Language
 ''' fresh copy of its folder; edit mode on files runs here.
 ''' </summary>
 Public Class LanguageTests
+    Implements IDisposable
     Private Shared ReadOnly Here As String = Path.GetDirectoryName(GetType(LanguageTests).Assembly.Location)
+    ''' <summary>The folders of one test, removed after it.</summary>
+    Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "se-language-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Directory.Exists(Root) Then Directory.Delete(Root, True)
+    End Sub
 
     ''' <summary>Runs the probe in folder, first a copy of the probe with its texts, and reads its lines.</summary>
-    Private Shared Function RunProbe(ByRef folder As String, ByVal args As String) As Dictionary(Of String, String)
+    Private Function RunProbe(ByRef folder As String, ByVal args As String) As Dictionary(Of String, String)
         If folder Is Nothing Then
-            folder = Path.Combine(Path.GetTempPath(), "probe-" & Guid.NewGuid().ToString("N"))
+            folder = Path.Combine(Root, "probe-" & Guid.NewGuid().ToString("N"))
             Directory.CreateDirectory(Path.Combine(folder, "de"))
             For Each name As String In {"LanguageProbe.exe", "SeLanguage.dll", "ProbeTexts.resx", "ProbeTexts.de.resx", "TranslatorLanguage.resx", "de/LanguageProbe.resources.dll"}
                 File.Copy(Path.Combine(Here, name), Path.Combine(folder, name))
@@ -33,7 +40,7 @@ Public Class LanguageTests
         Return lines
     End Function
 
-    Private Shared Function RunProbe(ByVal args As String) As Dictionary(Of String, String)
+    Private Function RunProbe(ByVal args As String) As Dictionary(Of String, String)
         Dim folder As String = Nothing
         Return RunProbe(folder, args)
     End Function
@@ -106,8 +113,8 @@ Public Class LanguageTests
     End Sub
 
     ''' <summary>Writes T.resx and T.de.resx into a new folder.</summary>
-    Private Shared Function TextFolder() As String
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "texts-" & Guid.NewGuid().ToString("N"))
+    Private Function TextFolder() As String
+        Dim folder As String = Path.Combine(Root, "texts")
         Directory.CreateDirectory(folder)
         File.Copy(Path.Combine(Here, "ProbeTexts.resx"), Path.Combine(folder, "T.resx"))
         File.Copy(Path.Combine(Here, "ProbeTexts.de.resx"), Path.Combine(folder, "T.de.resx"))
