@@ -112,6 +112,35 @@ Public Class LanguageTests
         Assert.False(r.ContainsKey("dialog"))
     End Sub
 
+    <Fact>
+    Public Sub EditDialogKeepsEditsAcrossEntries()
+        Thread.CurrentThread.CurrentUICulture = New CultureInfo("en")
+        Dim folder As String = Path.Combine(Root, "own")
+        Dim file As String = Path.Combine(folder, "TranslatorLanguage.resx")
+        Directory.CreateDirectory(folder)
+        IO.File.Copy(Path.Combine(Here, "TranslatorLanguage.resx"), file)
+        Using f As New frmEditRessource("TranslatorLanguage")
+            Dim c = Function(name As String) f.Controls.Find(name, True)(0)
+            ' A key may keep its control name; the list shows the part after the dot.
+            f.SetData(New SortedList(Of String, String) From {{"btn.Cancel", "TEXT_CANCEL"}, {"btn.Text", "TEXT_OK"}}, folder)
+            Dim texts As ComboBox = c("cboTexts")
+            f.Show()
+            Assert.Equal("Cancel|Cancel", texts.Text & "|" & c("txtNewText").Text)
+            c("txtNewText").Text = "Abort"
+            texts.SelectedIndex = 1
+            Assert.Equal("OK", c("txtNewText").Text)
+            texts.SelectedIndex = 0
+            Assert.Equal("Abort", c("txtNewText").Text)
+            CType(c("Button1"), Button).PerformClick()
+        End Using
+        Assert.Contains("<value>Abort</value>", IO.File.ReadAllText(file))
+        ' No texts at all leave an empty list.
+        Using f As New frmEditRessource("TranslatorLanguage")
+            f.SetData(New SortedList(Of String, String), folder)
+            Assert.Equal(0, CType(f.Controls.Find("cboTexts", True)(0), ComboBox).Items.Count)
+        End Using
+    End Sub
+
     ''' <summary>Writes T.resx and T.de.resx into a new folder.</summary>
     Private Function TextFolder() As String
         Dim folder As String = Path.Combine(Root, "texts")

@@ -123,8 +123,10 @@ Public Class Translator
       If Not token Is Nothing Then
         Return token.SelectSingleNode("value").InnerText
       Else
-        ' A name missing from the language file is read from the neutral .resx instead.
+        ' A name missing from the language file is read from the neutral .resx instead, and a
+        ' name missing from both gives the name itself, as outside edit mode.
         Dim TokenDefault As XmlNode = m_LngDefaultFile.SelectSingleNode("root/data[@name='" & TextName & "']")
+        If TokenDefault Is Nothing Then Return TextName
         Return TokenDefault.SelectSingleNode("value").InnerText
       End If
     Else
@@ -166,6 +168,8 @@ Public Class Translator
       ' On failure this retries with the invariant culture.
       sText = m_ResourceMan.GetString(TextName, New System.Globalization.CultureInfo(""))
     End Try
+    ' A name that no resource holds gives the name itself.
+    If sText Is Nothing Then sText = TextName
     Return sText
   End Function
 

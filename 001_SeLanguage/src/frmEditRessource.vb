@@ -28,8 +28,8 @@ Public Class frmEditRessource
 
         For Each kvp As KeyValuePair(Of String, String) In ControlTexts
             ' Each entry shows the key after its first dot, and a key without a dot stays whole
-            ' because InStr then returns 0. The shown item is used again as the key into
-            ' m_ControlTexts.
+            ' because InStr then returns 0. The entries keep the order of m_ControlTexts, so the
+            ' selected index finds the text name.
             cboTexts.Items.Add(kvp.Key.Substring(InStr(kvp.Key, ".")))
         Next
 
@@ -43,37 +43,41 @@ Public Class frmEditRessource
         ' m_LngFile, so both files must be loaded before this line.
         If (cboTexts.Items.Count > 0) Then
             cboTexts.SelectedIndex = 0
+            Dim Node As Xml.XmlNode = m_LngDefaultFile.SelectSingleNode("root/data[@name='" & m_ControlTexts.Values(cboTexts.SelectedIndex) & "']")
+            txtDefaultLanguageText.Text = If(Node Is Nothing, "", Node.SelectSingleNode("value").InnerText)
         End If
-        Dim Node As Xml.XmlNode = m_LngDefaultFile.SelectSingleNode("root/data[@name='" & m_ControlTexts(cboTexts.SelectedItem) & "']")
-        txtDefaultLanguageText.Text = Node.SelectSingleNode("value").InnerText
 
     End Sub
 
     Private Sub cboTexts_SelectedValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboTexts.SelectedValueChanged
-        m_ActNode = m_LngFile.SelectSingleNode("root/data[@name='" & m_ControlTexts(cboTexts.SelectedItem) & "']")
+        m_ActNode = m_LngFile.SelectSingleNode("root/data[@name='" & m_ControlTexts.Values(cboTexts.SelectedIndex) & "']")
+        Dim bHeld As Boolean = Not m_ActNode Is Nothing
         If m_ActNode Is Nothing Then
             ' A missing entry is added as an empty data/value element under root, so typing always
             ' has a node to write into.
             Dim NewNode As Xml.XmlNode = m_LngFile.CreateElement("data")
             Dim nameAttribute As Xml.XmlAttribute = m_LngFile.CreateAttribute("name")
-            nameAttribute.Value = m_ControlTexts(cboTexts.SelectedItem)
+            nameAttribute.Value = m_ControlTexts.Values(cboTexts.SelectedIndex)
             NewNode.Attributes.Append(nameAttribute)
             Dim newValueNode As Xml.XmlNode = m_LngFile.CreateElement("value")
             NewNode.AppendChild(newValueNode)
             m_LngFile.SelectSingleNode("root").AppendChild(NewNode)
-            m_ActNode = m_LngFile.SelectSingleNode("root/data[@name='" & m_ControlTexts(cboTexts.SelectedItem) & "']")
+            m_ActNode = m_LngFile.SelectSingleNode("root/data[@name='" & m_ControlTexts.Values(cboTexts.SelectedIndex) & "']")
         End If
         ' Setting txtNewText.Text raises TextChanged, so the shown text is written into the node
-        ' even if the user types nothing. The dialog's own file is read through its own
-        ' translator, and other files through the module's shared one.
-        If m_sResourceFilenameWithoutPath = "TranslatorLanguage" Then
-            txtNewText.Text = m_cTranslator.GetText(m_ControlTexts(cboTexts.SelectedItem))
+        ' even if the user types nothing. An entry already in the document shows its text there,
+        ' edits not yet saved included. A new one takes its text from the dialog's own translator
+        ' for the dialog's own file, and from the module's shared one for other files.
+        If bHeld Then
+            txtNewText.Text = m_ActNode.SelectSingleNode("value").InnerText
+        ElseIf m_sResourceFilenameWithoutPath = "TranslatorLanguage" Then
+            txtNewText.Text = m_cTranslator.GetText(m_ControlTexts.Values(cboTexts.SelectedIndex))
         Else
-            txtNewText.Text = GetText(m_ControlTexts(cboTexts.SelectedItem))
+            txtNewText.Text = GetText(m_ControlTexts.Values(cboTexts.SelectedIndex))
         End If
 
-        Dim Node As Xml.XmlNode = m_LngDefaultFile.SelectSingleNode("root/data[@name='" & m_ControlTexts(cboTexts.SelectedItem) & "']")
-        txtDefaultLanguageText.Text = Node.SelectSingleNode("value").InnerText
+        Dim Node As Xml.XmlNode = m_LngDefaultFile.SelectSingleNode("root/data[@name='" & m_ControlTexts.Values(cboTexts.SelectedIndex) & "']")
+        txtDefaultLanguageText.Text = If(Node Is Nothing, "", Node.SelectSingleNode("value").InnerText)
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -89,6 +89,7 @@ Public Module modExtensions
             Dim frm As New frmEditRessource(sResourceFilenameWithoutPath)
             frm.SetData(ControlTexts, sResourcePath)
             frm.ShowDialog()
+            frm.Dispose()
             ' Runs after both OK and Cancel, so the form shows the texts as they now stand.
             Call p_callTranslate(c)
         Else
@@ -216,8 +217,8 @@ Public Module modExtensions
 
     ''' <summary>
     ''' Names joined by "|" are looked up one by one and concatenated, so "TXT_A|TXT_B" gives
-    ''' GetText("TXT_A") &amp; GetText("TXT_B"). If all come back empty, the raw name is shown, so a
-    ''' missing text stays visible.
+    ''' GetText("TXT_A") &amp; GetText("TXT_B"). A name without a text comes back as itself, and if
+    ''' all come back empty, the raw name is shown, so a missing text stays visible.
     ''' </summary>
     Private Function p_GetTextFromTextName(ByVal sTextName As String) As String
         Dim sReturnString = ""
