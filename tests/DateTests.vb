@@ -61,10 +61,19 @@ Public Class DateTests
 
     <Fact>
     Public Sub DateTimeGivesItsDay()
-        Dim d As New Se.Date(2023, 8, 15)
-        For Each h As Integer In {0, 1, 12, 23}
-            Assert.True(d.ToDateTime(TimeSpan.FromHours(h) + TimeSpan.FromMinutes(59)).ToDate() = d)
-        Next
+        ' Local time is two hours ahead of UTC on that day.
+        Environment.SetEnvironmentVariable("TZ", "Europe/Berlin")
+        TimeZoneInfo.ClearCachedData()
+        Try
+            Dim d As New Se.Date(2023, 8, 15)
+            Assert.Equal(New System.DateTime(2023, 8, 15, 8, 0, 0), New System.DateTime(d.ToDateTime(TimeSpan.FromHours(8)).Ticks))
+            For Each h As Integer In {0, 1, 12, 23}
+                Assert.True(d.ToDateTime(TimeSpan.FromHours(h) + TimeSpan.FromMinutes(59)).ToDate() = d)
+            Next
+        Finally
+            Environment.SetEnvironmentVariable("TZ", Nothing)
+            TimeZoneInfo.ClearCachedData()
+        End Try
         Assert.Equal(System.DateTime.Now.Date, New System.DateTime(Se.DateTime.Now.Ticks).Date)
     End Sub
 

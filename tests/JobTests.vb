@@ -4,8 +4,8 @@ Imports System.Windows.Forms
 Public Class JobTests
     ''' <summary>Waits, a few seconds at most, until the condition holds.</summary>
     Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
-        Dim deadline As Date = Date.Now.AddSeconds(5)
-        While Not condition() AndAlso Date.Now < deadline
+        Dim deadline As Date = Date.UtcNow.AddSeconds(5)
+        While Not condition() AndAlso Date.UtcNow < deadline
             Thread.Sleep(5)
         End While
         Return condition()

@@ -16,6 +16,8 @@ Public Class TransactionTests
         n.Dec(n)
         Assert.Equal(Short.MaxValue, n.Int16)
         Assert.Equal(-3S, New Se.Transaction16(Short.MaxValue - 1S).CompareTo(New Se.Transaction16(Short.MinValue + 1S)))
+        ' Half the circle apart: the distance is told, not an overflow.
+        Assert.Equal(Short.MinValue, New Se.Transaction16(0).CompareTo(New Se.Transaction16(Short.MinValue)))
     End Sub
 
     <Fact>

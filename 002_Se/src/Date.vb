@@ -75,9 +75,9 @@ Public Structure [Date]
     End Sub
 
     Public Function ToDateTime(ByVal TimeOfDay As TimeSpan) As DateTime
-        ' The result is the stored ticks plus TimeOfDay minus 12 hours, as local ticks. At
-        ' UTC+2 the stored 14:00 with TimeOfDay 08:00 gives 10:00.
-        Return New DateTime(New System.DateTime(_Ticks, DateTimeKind.Local).Add(TimeOfDay).Subtract(TimeSpan.FromHours(12)))
+        ' The stored day is read on the UTC side and TimeOfDay is added as local time, so at
+        ' UTC+2 TimeOfDay 08:00 gives 08:00 local on that day.
+        Return New DateTime(New System.DateTime(New System.DateTime(_Ticks, DateTimeKind.Local).ToUniversalTime.Date.Ticks, DateTimeKind.Local).Add(TimeOfDay))
     End Function
 
     Public ReadOnly Property Ticks() As Long

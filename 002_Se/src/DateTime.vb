@@ -22,8 +22,11 @@ Public Structure DateTime
         End Get
     End Property
 
+    ''' <summary>
+    ''' The local calendar day, as [Date].Now and [Date].ToDateTime count it.
+    ''' </summary>
     Public Function ToDate() As [Date]
-        Return New [Date](Ticks)
+        Return New [Date](_Value.Year, _Value.Month, _Value.Day)
     End Function
 
     ''' <summary>

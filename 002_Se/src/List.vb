@@ -158,9 +158,14 @@ Public Class List
                 _delayEvent.Close()
                 _delayEvent = Nothing
             End If
+            ' The jobs are released, so they can be added to another list.
+            For Each De As DictionaryEntry In _hTable
+                CType(De.Value, Job).JobList = Nothing
+            Next
             _sorted.Clear()
             _hTable.Clear()
         End SyncLock
+        If _Async IsNot Nothing Then _Async.Dispose()
     End Sub
 
     Public Overridable Sub Add(ByVal job As Job)
@@ -186,11 +191,12 @@ Public Class List
                 Throw New Se.Exception.Key.DupName(0, 0, 0)
             End If
 
-            _NextIndex += 1
+            ' Lists with their own SyncRoot count at the same time, so the step is atomic.
+            Dim _Index As Long = Interlocked.Increment(_NextIndex)
 
             ' Example: level 2 with arrival 5 gives (2 << 55) Or 5; every level 1 key is
             ' smaller, so lower levels come out first and equal levels in arrival order.
-            job._NextTime = _NextIndex Or (CLng(Level) << 55)
+            job._NextTime = _Index Or (CLng(Level) << 55)
 
             job.JobList = Me
             _sorted.Add(job._NextTime, job.Key)
@@ -529,9 +535,13 @@ Public Class TimeList
                 _delayEvent.Close()
                 _delayEvent = Nothing
             End If
+            For Each De As DictionaryEntry In _hTable
+                CType(De.Value, Job).JobList = Nothing
+            Next
             _sorted.Clear()
             _hTable.Clear()
         End SyncLock
+        If _Async IsNot Nothing Then _Async.Dispose()
     End Sub
 
     Public Overridable Sub Add(ByVal msDelay As Integer, ByVal job As Job)

@@ -94,9 +94,10 @@ Public Structure Transaction16
             Dim z As Int32 = (Value.Int16 And &HFFFF)
 
             If z > u Then
-                ' When Value is ahead by the short way, the direct gap is returned negated.
-                ' Otherwise the gap going round the wrap is returned as positive.
-                If (z - u) < (u + &H10000L - z) Then Return -(z - u) Else Return (u + &H10000L - z)
+                ' When Value is ahead by the short way or by exactly half the circle, the direct
+                ' gap is returned negated, so it always fits. Otherwise the gap going round the
+                ' wrap is returned as positive.
+                If (z - u) <= (u + &H10000L - z) Then Return -(z - u) Else Return (u + &H10000L - z)
             Else
                 If (u - z) < (z + &H10000L - u) Then Return +(u - z) Else Return -(z + &H10000L - u)
             End If
@@ -209,7 +210,7 @@ Public Structure Transaction32
             Dim z As Int64 = (Value.Int32 And &HFFFFFFFFL)
 
             If z > u Then
-                If (z - u) < (u + &H100000000L - z) Then Return -(z - u) Else Return (u + &H100000000L - z)
+                If (z - u) <= (u + &H100000000L - z) Then Return -(z - u) Else Return (u + &H100000000L - z)
             Else
                 If (u - z) < (z + &H100000000L - u) Then Return +(u - z) Else Return -(z + &H100000000L - u)
             End If
