@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports System.Windows.Forms
 
 Public Class JobTests
     ''' <summary>Waits, a few seconds at most, until the condition holds.</summary>
