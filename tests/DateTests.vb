@@ -62,6 +62,7 @@ Public Class DateTests
     <Fact>
     Public Sub DateTimeGivesItsDay()
         ' Local time is two hours ahead of UTC on that day.
+        Dim zone As String = Environment.GetEnvironmentVariable("TZ")
         Environment.SetEnvironmentVariable("TZ", "Europe/Berlin")
         TimeZoneInfo.ClearCachedData()
         Try
@@ -71,7 +72,7 @@ Public Class DateTests
                 Assert.True(d.ToDateTime(TimeSpan.FromHours(h) + TimeSpan.FromMinutes(59)).ToDate() = d)
             Next
         Finally
-            Environment.SetEnvironmentVariable("TZ", Nothing)
+            Environment.SetEnvironmentVariable("TZ", zone)
             TimeZoneInfo.ClearCachedData()
         End Try
         Assert.Equal(System.DateTime.Now.Date, New System.DateTime(Se.DateTime.Now.Ticks).Date)
