@@ -37,6 +37,6 @@ Public Structure DateTime
         Dim t As Long = System.Diagnostics.Stopwatch.GetTimestamp()
         Dim f As Long = System.Diagnostics.Stopwatch.Frequency
         ' Whole seconds and the remainder are scaled apart, so the product cannot overflow.
-        Return (t \ f) * 10000000L + (t Mod f) * 10000000L \ f
+        Return (t \ f) * TimeSpan.TicksPerSecond + (t Mod f) * TimeSpan.TicksPerSecond \ f
     End Function
 End Structure

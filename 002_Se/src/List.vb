@@ -41,8 +41,6 @@ Public Class List
     Private Shared _NextIndex As Long
 
     Public Sub New(ByVal capacity As Integer, ByVal ThreadName As String, ByVal InvokeCurrentThread As Boolean, ByVal Enable As Boolean, ByVal SyncRoot As Object)
-        Dim _SortedRoot As Object
-
         ' Capacity is held between 256 and 8192; for example 100 becomes 256 and 10000 becomes
         ' 8192.
         If capacity < 256 Then
@@ -79,7 +77,6 @@ Public Class List
             _thread.Name = ThreadName
             _thread.Start()
         End SyncLock
-        _SortedRoot = _sorted.SyncRoot
     End Sub
 
     Public Sub New(ByVal capacity As Integer, ByVal ThreadName As String, ByVal InvokeCurrentThread As Boolean, Optional ByVal Enable As Boolean = True)
@@ -571,7 +568,7 @@ Public Class TimeList
             job._Delay = msDelay
             ' msDelay is widened to Long before multiplying, so even Integer.MaxValue ms adds
             ' about 2.1E13 units without overflow; 250 ms adds 2,500,000.
-            job._NextTime = _Time + (msDelay * 10000L)
+            job._NextTime = _Time + (msDelay * TimeSpan.TicksPerMillisecond)
             job.JobList = Me
             ' SortedList keys must be unique, so a taken due time is pushed forward one unit
             ' at a time until free; two jobs due at T become T and T + 1.
@@ -638,7 +635,7 @@ Public Class TimeList
             Dim _Time As Long = DateTime.PerformanceCounter()
 
             _job._Delay = msDelay
-            _job._NextTime = _Time + (msDelay * 10000L)
+            _job._NextTime = _Time + (msDelay * TimeSpan.TicksPerMillisecond)
             _Index = _sorted.IndexOfKey(_job._NextTime)
             If _Index < 0 Then
                 _sorted.Add(_job._NextTime, _job.Key)
@@ -680,7 +677,7 @@ Public Class TimeList
         End If
 
         Dim _job As Job
-        Dim _IsNewLastRoot As Boolean
+        Dim _IsNotFirst As Boolean
         SyncLock _SyncRoot
             _job = _hTable(key)
             If _job Is Nothing OrElse _sorted.Count = 0 Then
@@ -689,11 +686,11 @@ Public Class TimeList
 
             ' Removing a job that is not the head leaves the worker's wait unchanged, so no
             ' signal is sent.
-            _IsNewLastRoot = CType(_sorted.GetKey(0), Long) <> _job._NextTime
+            _IsNotFirst = CType(_sorted.GetKey(0), Long) <> _job._NextTime
             _hTable.Remove(key)
             _sorted.Remove(_job._NextTime)
             _job.JobList = Nothing
-            If _IsNewLastRoot Then
+            If _IsNotFirst Then
                 Return _job
             End If
             If _delayEvent Is Nothing Then
@@ -806,7 +803,7 @@ Public Class TimeList
             If _sorted.Count = 0 Then
                 Return -1
             End If
-            Dim _Delay As Long = (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ 10000
+            Dim _Delay As Long = (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ TimeSpan.TicksPerMillisecond
             If _Delay < 0 Then _Delay = 0
             Return CInt(_Delay)
         End SyncLock
@@ -824,7 +821,7 @@ Public Class TimeList
             End If
             ' Integer division lets a job be taken up to just under 2 ms early: 19,999 units
             ' ahead gives 1 and passes.
-            If (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ 10000 > 1 Then
+            If (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ TimeSpan.TicksPerMillisecond > 1 Then
                 Return Nothing
             End If
 
@@ -862,7 +859,7 @@ Public Class TimeList
             If _sorted.Count = 0 Then
                 Return Nothing
             End If
-            If (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ 10000 > 1 Then
+            If (CType(_sorted.GetKey(0), Long) - DateTime.PerformanceCounter()) \ TimeSpan.TicksPerMillisecond > 1 Then
                 Return Nothing
             End If
 
@@ -878,7 +875,7 @@ Public Class TimeList
 
             Dim _Time As Long = DateTime.PerformanceCounter()
             _job._Delay = msDelay
-            _job._NextTime = _Time + (msDelay * 10000L)
+            _job._NextTime = _Time + (msDelay * TimeSpan.TicksPerMillisecond)
             _Index = _sorted.IndexOfKey(_job._NextTime)
             If _Index < 0 Then
                 _sorted.Add(_job._NextTime, _job.Key)
