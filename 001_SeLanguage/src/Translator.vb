@@ -31,21 +31,19 @@ Public Class Translator
       m_sResourePath = Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly.Location), "..\..\")
     End If
 
-    Dim Rm As ResourceManager
     If sResourceFileNameWithoutPath = "TranslatorLanguage" Then
       ' This name is resolved from this library's own assembly, not from the application's.
-      Rm = New ResourceManager("Se.Language.TranslatorLanguage", System.Reflection.Assembly.GetExecutingAssembly())
+      m_ResourceMan = New ResourceManager("Se.Language.TranslatorLanguage", System.Reflection.Assembly.GetExecutingAssembly())
     Else
       ' The embedded name may or may not carry the entry assembly name as a prefix. This checks
       ' the unprefixed form first.
       If System.Reflection.Assembly.GetEntryAssembly().GetManifestResourceNames().Contains(m_sResourceFileNameWithoutPath & ".resources") Then
-        Rm = New ResourceManager(m_sResourceFileNameWithoutPath, System.Reflection.Assembly.GetEntryAssembly)
+        m_ResourceMan = New ResourceManager(m_sResourceFileNameWithoutPath, System.Reflection.Assembly.GetEntryAssembly)
       Else
-        Rm = New ResourceManager(System.Reflection.Assembly.GetEntryAssembly().GetName().Name & "." & m_sResourceFileNameWithoutPath, System.Reflection.Assembly.GetEntryAssembly)
+        m_ResourceMan = New ResourceManager(System.Reflection.Assembly.GetEntryAssembly().GetName().Name & "." & m_sResourceFileNameWithoutPath, System.Reflection.Assembly.GetEntryAssembly)
       End If
     End If
 
-    m_ResourceMan = Rm
     m_LngDefaultFile = New XmlDocument
     If File.Exists(p_GetDefaultRessourceFileName) = True Then
       m_LngDefaultFile.Load(p_GetDefaultRessourceFileName)
